@@ -20,14 +20,17 @@ Namespace Un4seen.Bass
         Private Shared ReadOnly channels As New Dictionary(Of Integer, Channel)
         Private Shared ReadOnly clock As Stopwatch = Stopwatch.StartNew()
         Private Shared lastHandle As Integer = 0
+        Private Shared initialised As Boolean = False
 
+        ''' <summary>Opens the default device (-1).</summary>
         Public Shared Function BASS_Init(ByVal device As Integer, ByVal freq As Integer, ByVal flags As BASSInit, ByVal win As IntPtr) As Boolean
-            Return device = -1
+            initialised = device = -1
+            Return initialised
         End Function
 
-        ''' <summary>Reads the RIFF header: 0 when the file is missing or is not a WAV file.</summary>
+        ''' <summary>Reads the RIFF header: 0 before BASS_Init, or when the file is missing or is not a WAV file.</summary>
         Public Shared Function BASS_StreamCreateFile(ByVal file As String, ByVal offset As Long, ByVal length As Long, ByVal flags As Integer) As Integer
-            If Not IO.File.Exists(file) Then Return 0
+            If Not initialised OrElse Not IO.File.Exists(file) Then Return 0
             Dim ch As New Channel With {.File = file}
             Using reader As New IO.BinaryReader(IO.File.OpenRead(file))
                 If reader.BaseStream.Length < 12 OrElse Text.Encoding.ASCII.GetString(reader.ReadBytes(4)) <> "RIFF" Then Return 0
@@ -120,8 +123,9 @@ Namespace Un4seen.Bass
             Return True
         End Function
 
-        ''' <summary>Frees every stream.</summary>
+        ''' <summary>Frees every stream and ends the init.</summary>
         Public Shared Function BASS_Free() As Boolean
+            initialised = False
             For Each handle As Integer In AllHandles()
                 BASS_StreamFree(handle)
             Next
