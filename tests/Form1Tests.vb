@@ -18,13 +18,13 @@ Public Class Form1Tests
         Next
     End Sub
 
-    ''' <summary>Opens the window, selects a scale, toggles the named check boxes and types the keys.</summary>
+    ''' <summary>Opens the window, selects a scale other than the first, toggles the named check boxes and types the keys.</summary>
     Private Function Play(ByVal scale As Integer, ByVal typed As String, ParamArray toggled() As String) As microjam.Form1
         Dim form As New microjam.Form1
         forms.Add(form)
         form.Show()
         Dim list As ListBox = form.Controls("ListBox1")
-        list.SelectedIndex = scale
+        If scale > 0 Then list.SelectedIndex = scale
         For Each name As String In toggled
             Dim box As CheckBox = form.Controls(name)
             box.Checked = Not box.Checked
