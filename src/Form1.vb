@@ -58,9 +58,10 @@ Public Class Form1
 
 
     Public Sub playsound(ByRef file)
-        '-- if file is already playing, then stop it
-        If Not file.Stream = Nothing And Not Bass.BASS_ChannelIsActive(file.stream) Then
+        '-- if file has finished playing, then stop and free it
+        If Not file.Stream = Nothing And Bass.BASS_ChannelIsActive(file.stream) = BASSActive.BASS_ACTIVE_STOPPED Then
             Bass.BASS_ChannelStop(file.stream)
+            Bass.BASS_StreamFree(file.stream)
             file.stream = Nothing
         End If
 

@@ -7,6 +7,11 @@ Namespace Un4seen.Bass
         BASS_DEVICE_DEFAULT = 0
     End Enum
 
+    Public Enum BASSActive
+        BASS_ACTIVE_STOPPED = 0
+        BASS_ACTIVE_PLAYING = 1
+    End Enum
+
     Public Class Bass
         Private Class Channel
             Public File As String
@@ -87,13 +92,13 @@ Namespace Un4seen.Bass
             Return True
         End Function
 
-        ''' <summary>True until the channel's frames have been played through at its frequency.</summary>
-        Public Shared Function BASS_ChannelIsActive(ByVal handle As Integer) As Boolean
+        ''' <summary>Playing until the channel's frames have been played through at its frequency.</summary>
+        Public Shared Function BASS_ChannelIsActive(ByVal handle As Integer) As BASSActive
             Dim ch As Channel = Find(handle)
-            If ch Is Nothing Then Return False
+            If ch Is Nothing Then Return BASSActive.BASS_ACTIVE_STOPPED
             SyncLock ch
                 Advance(ch)
-                Return ch.Playing
+                Return If(ch.Playing, BASSActive.BASS_ACTIVE_PLAYING, BASSActive.BASS_ACTIVE_STOPPED)
             End SyncLock
         End Function
 

@@ -29,9 +29,13 @@ Public Class Form1Tests
             Dim box As CheckBox = form.Controls(name)
             box.Checked = Not box.Checked
         Next
+        Return Press(form, typed)
+    End Function
+
+    Private Shared Function Press(ByVal form As microjam.Form1, ByVal typed As String) As microjam.Form1
         Dim onKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         For Each key As Char In typed
-            onKeyPress.Invoke(list, {New KeyPressEventArgs(key)})
+            onKeyPress.Invoke(form.Controls("ListBox1"), {New KeyPressEventArgs(key)})
         Next
         Return form
     End Function
@@ -65,6 +69,12 @@ Public Class Form1Tests
         Play(0, "aa")
         Assert.Equal(before + 1, Regex.Matches(played.ToString(), "play ").Count)
         Assert.Matches("play (\d+) .*\n(.*\n)*freq \1 11025 Hz\s*$", played.ToString())
+        ' "[" plays at 197568 Hz, so its 2 s sample ends within half a second.
+        Dim ended As microjam.Form1 = Play(0, "[")
+        Dim first As String = Regex.Match(played.ToString(), "play (\d+) .* 197568 Hz\s*$").Groups(1).Value
+        Threading.Thread.Sleep(600)
+        Press(ended, "[")
+        Assert.Matches("free " & first & "\s+freq \d+ 197568 Hz\s+play \d+ .* 197568 Hz\s*$", played.ToString())
     End Sub
 
     <Fact>
