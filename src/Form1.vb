@@ -102,37 +102,21 @@ Public Class Form1
         Bass.BASS_Free()
     End Sub
     Private Sub realign()
-        Dim dotz1 As Integer = 0
         Dim firstnote As Single = 0
         Dim currentnote As Single = 0
         Dim i As Integer
-        Dim averagenote As Single
         Dim hightone As Single
         Dim hightwo As Single
         Dim hightre As Single
-        Dim lowone As Single
-        Dim lowtwo As Single
-        Dim lowthree As Single
         Dim highest As Single
         Dim lowest As Single
         Dim fixit As Single
         Dim cc As clusterchord
         Dim displaystring As String
-        Dim equa As Single
-        Dim tworatio As Single = -1
-        Dim threeratio As Single = -1
-        Dim ratio As Single = 1
-        Dim tempthing As Single
-        Dim thevarindex As Integer
-        Dim originit As Single
-        Dim streamtemp As Integer
         Dim notes() As notestruct
         Dim actualoriginit As Single = 0
-        Dim whichone As Integer
         displaystring = ""
-        Dim lastbend As Single = -1
         Dim highindex As Integer = 0
-        Dim bentlast As Boolean = False
         Dim becomeorig As Boolean = False
         cc = New clusterchord
         highest = -1
@@ -180,7 +164,6 @@ Public Class Form1
                 becomeorig = False
             End If
         Next sonov
-        Dim ouch As Boolean = False
 
         i = 0
         ' Sentinel after the last gathered note.
@@ -198,7 +181,6 @@ Public Class Form1
             i += 1
         Loop
 
-        Dim whichone2 As Integer
         Label2.Text = ""
 
 
@@ -365,8 +347,6 @@ Public Class Form1
     End Sub
    
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim p As New param
-
         ListBox1.Items.Add(" Baby scale 1")
         ListBox1.Items.Add(" Baby scale 2")
         ListBox1.Items.Add(" Baby scale 3")
