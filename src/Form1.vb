@@ -51,7 +51,6 @@ Public Class Form1
     Dim cantonesescale() As Single = {-1, 1.145, 1.272, 1.4264, 1.594, 1.7844, 1.9044}
     Dim dimensionECT3() As Single = {1, 1.0516, 1.12, -1.2, 1.338, 1.434, 1.5, 1.5939, 1.673, -1.792, 1.868}
     Dim startoctave As Single = 0.25
-    Dim c As Char
     Dim scaleindex As Integer
     Dim streamindex As Integer
     Dim octave As Single
@@ -316,8 +315,7 @@ Public Class Form1
         Dim j As Integer
         Dim found As Boolean = False
         For Each b As Char In notes
-            c = b
-            If e.KeyChar = c Then
+            If e.KeyChar = b Then
                 sfile(streamindex).name = "PIANO56.wav"
                 ' Key position picks the scale degree, and octave doubles each time the scale
                 ' wraps. Example: Baby scale 1 from 0.25: "a" gives 0.25, and "h", the sixth key,
