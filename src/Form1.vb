@@ -69,11 +69,11 @@ Public Class Form1
         If Not file.Stream = Nothing And Bass.BASS_ChannelIsActive(file.stream) Then
             'Uh, oh. Keyboard jamming! We're going to either have to resort to midi.. or to C++... 
             'to get concurrency.. unless we use mouse events.
-            Bass.BASS_ChannelSetAttribute(file.Stream, 1, (Math.Abs(file.ratio)) * 44100.0)
+            Bass.BASS_ChannelSetAttribute(file.Stream, BASSAttribute.BASS_ATTRIB_FREQ, (Math.Abs(file.ratio)) * 44100.0)
         ElseIf Not Bass.BASS_ChannelIsActive(file.stream) Or file.stream = Nothing Then
             '-- if not playing, then load the file and play 
             file.stream = Bass.BASS_StreamCreateFile(file.name, 0, 0, 0)
-            Bass.BASS_ChannelSetAttribute(file.Stream, 1, (Math.Abs(file.ratio)) * 44100.0)
+            Bass.BASS_ChannelSetAttribute(file.Stream, BASSAttribute.BASS_ATTRIB_FREQ, (Math.Abs(file.ratio)) * 44100.0)
             Bass.BASS_ChannelPlay(file.Stream, False)
         End If
         ' Set on every path, because Form1_KeyPress waits for this flag.
@@ -293,9 +293,8 @@ Public Class Form1
             ' pass also overwrote orignotes with the raised value.
             If Not (notes(i).notes = notes(i).orignotes) Or (notes(i).bent) Then
 
-                ' Attribute 1 is the playback frequency, so a ratio of 1 plays the sample at 44100
-                ' Hz.
-                Bass.BASS_ChannelSetAttribute(notes(i).stream, 1, notes(i).notes * 44100.0)
+                ' A ratio of 1 plays the sample at 44100 Hz.
+                Bass.BASS_ChannelSetAttribute(notes(i).stream, BASSAttribute.BASS_ATTRIB_FREQ, notes(i).notes * 44100.0)
             End If
             i += 1
         Loop

@@ -7,6 +7,10 @@ Namespace Un4seen.Bass
         BASS_DEVICE_DEFAULT = 0
     End Enum
 
+    Public Enum BASSAttribute
+        BASS_ATTRIB_FREQ = 1
+    End Enum
+
     Public Enum BASSActive
         BASS_ACTIVE_STOPPED = 0
         BASS_ACTIVE_PLAYING = 1
@@ -68,10 +72,10 @@ Namespace Un4seen.Bass
             End SyncLock
         End Function
 
-        ''' <summary>Attribute 1 is the playback frequency in Hz.</summary>
-        Public Shared Function BASS_ChannelSetAttribute(ByVal handle As Integer, ByVal attrib As Integer, ByVal value As Single) As Boolean
+        ''' <summary>Sets the playback frequency in Hz.</summary>
+        Public Shared Function BASS_ChannelSetAttribute(ByVal handle As Integer, ByVal attrib As BASSAttribute, ByVal value As Single) As Boolean
             Dim ch As Channel = Find(handle)
-            If ch Is Nothing OrElse attrib <> 1 Then Return False
+            If ch Is Nothing OrElse attrib <> BASSAttribute.BASS_ATTRIB_FREQ Then Return False
             SyncLock ch
                 Advance(ch)
                 ch.Frequency = value
