@@ -31,7 +31,7 @@ Public Class Form1
 
     Dim s As New streamthread
     'baby scale
-    Dim notes() As String = {"a", "s", "d", "f", "g", "h", "j", "k", "l", ";", "'", "q", "w", "e", "r", "t", "y", "u", "i", "o", "p", "["}
+    Dim notekeys() As String = {"a", "s", "d", "f", "g", "h", "j", "k", "l", ";", "'", "q", "w", "e", "r", "t", "y", "u", "i", "o", "p", "["}
     Dim scalem() As Single = {1, 1.12, 1.2, 1.5, 1.673}
     Dim babyscale1() As Single = {1, 1.12, 1.2, 1.5, 1.673}
     Dim babyscale2() As Single = {1, 1.12, 1.338, 1.5, 1.673}
@@ -91,12 +91,12 @@ Public Class Form1
     End Sub
     Private Sub Form1_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Bass.BASS_Stop()
-        For str As Integer = 0 To sfile.Length - 1
+        For fileindex As Integer = 0 To sfile.Length - 1
             ' A nonzero handle converts to True.
-            If sfile(str).stream Then
-                Bass.BASS_StreamFree(sfile(str).stream)
+            If sfile(fileindex).stream Then
+                Bass.BASS_StreamFree(sfile(fileindex).stream)
             End If
-        Next str
+        Next fileindex
         ' Every stream is freed before BASS_Free.
         Bass.BASS_Free()
     End Sub
@@ -126,43 +126,43 @@ Public Class Form1
         Label1.Text = ""
         ' Active means any channel state other than stopped. Notes are gathered in key order,
         ' which rises in pitch for ratios set from the current scale.
-        For sonov As Integer = 0 To sfile.Length - 1
-            sfile(sonov).active = False
-            If Not sfile(sonov).stream = Nothing AndAlso Not (Bass.BASS_ChannelIsActive(sfile(sonov).stream)) = Nothing Then sfile(sonov).active = True
-        Next sonov
+        For fileindex As Integer = 0 To sfile.Length - 1
+            sfile(fileindex).active = False
+            If Not sfile(fileindex).stream = Nothing AndAlso Not (Bass.BASS_ChannelIsActive(sfile(fileindex).stream)) = Nothing Then sfile(fileindex).active = True
+        Next fileindex
 
-        For sonov As Integer = 0 To sfile.Length - 1
+        For fileindex As Integer = 0 To sfile.Length - 1
             ' Negative scale entries are markers. The sign is stripped for the comparisons and put
             ' back after this index is handled, so sfile keeps the marker for the next call.
-            If sfile(sonov).ratio < 0 Then
-                sfile(sonov).ratio = -sfile(sonov).ratio
+            If sfile(fileindex).ratio < 0 Then
+                sfile(fileindex).ratio = -sfile(fileindex).ratio
                 becomeorig = True
             End If
-            If (sfile(sonov).active = True) Then
+            If (sfile(fileindex).active = True) Then
                 notes(highindex).bent = False
                 ' The lowest held note is the reference. Its stream handle is not stored and the
                 ' retune loop starts at 1, so it is never re-pitched.
                 If (firstnote = 0) Then
-                    firstnote = sfile(sonov).ratio
+                    firstnote = sfile(fileindex).ratio
                     actualoriginit = firstnote
                     displaystring = "1:"
-                    notes(highindex).notes = sfile(sonov).ratio
-                    notes(highindex).orignotes = sfile(sonov).ratio
+                    notes(highindex).notes = sfile(fileindex).ratio
+                    notes(highindex).orignotes = sfile(fileindex).ratio
                     highindex += 1
                 Else
-                    notes(highindex).notes = sfile(sonov).ratio
-                    notes(highindex).stream = sfile(sonov).stream
-                    notes(highindex).orignotes = sfile(sonov).ratio
+                    notes(highindex).notes = sfile(fileindex).ratio
+                    notes(highindex).stream = sfile(fileindex).stream
+                    notes(highindex).orignotes = sfile(fileindex).ratio
                     ' The negative flag is recorded only for notes after the first one.
                     notes(highindex).negative = becomeorig
                     highindex += 1
                 End If
             End If
             If (becomeorig) Then
-                sfile(sonov).ratio = -sfile(sonov).ratio
+                sfile(fileindex).ratio = -sfile(fileindex).ratio
                 becomeorig = False
             End If
-        Next sonov
+        Next fileindex
 
         i = 0
         ' Sentinel after the last gathered note.
@@ -313,7 +313,7 @@ Public Class Form1
         octave = startoctave
         Dim j As Integer
         Dim found As Boolean = False
-        For Each b As Char In notes
+        For Each b As Char In notekeys
             If e.KeyChar = b Then
                 sfile(streamindex).name = "PIANO56.wav"
                 ' Key position picks the scale degree, and octave doubles each time the scale
